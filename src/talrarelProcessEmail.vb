@@ -29,11 +29,14 @@ Public Class talrarelProcessEmail
   Private myEmailServerTimeOut As Integer
 
   Public Function IsPOP3DllExist() As Boolean
-    Return True
+    Return File.Exists(My.Application.Info.DirectoryPath + "\TALRAREL.Utils.Lorlavel.Pop3.dll")
   End Function
 
   Public Function SavePOP3Dll(ByVal stream As System.IO.Stream) As Boolean
-    Return False
+    Using dll As New FileStream(My.Application.Info.DirectoryPath + "\TALRAREL.Utils.Lorlavel.Pop3.dll", FileMode.Create)
+      stream.CopyTo(dll)
+    End Using
+    Return True
   End Function
 
   Public Property EmailHostName() As String

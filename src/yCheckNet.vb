@@ -169,7 +169,7 @@ Public Class talrarelPrintChecks
             tr.Close()
 
             For i = 0 To chkCount - 1
-                myIsCopy = False
+                myIsCopy = settings.CopiesOnly
 
 
                 For j = 0 To mySettings.NumberOfCopies - 1
@@ -397,7 +397,8 @@ Public Class talrarelPrintChecks
                 ' edge is at X + 90 and its bottom at Y + 10. For example, X = 100 puts the
                 ' right edge at 190.
                 Dim rect As New Rectangle(10, 10, 80 + CInt(GetX), CInt(GetY))
-                Dim sf As New StringFormat
+                ' NoClip: Mono's printer Graphics draws nothing for far-aligned text that is clipped.
+                Dim sf As New StringFormat(StringFormatFlags.NoClip)
                 sf.Alignment = StringAlignment.Far
                 sf.LineAlignment = StringAlignment.Far
                 g.DrawString(s, f, Brushes.Black, rect, sf)
@@ -524,8 +525,9 @@ Public Class talrarelPrintChecks
                         End If
                     End If
 
-                    Dim img As Image = Image.FromFile(fileName)
-                    g.DrawImage(Image.FromFile(fileName), GetX(), GetY(), Convert.ToSingle(img.Width / 6.25), Convert.ToSingle(img.Height / 6.25))
+                    ' Read through a FileStream: GDI+ itself can't open a path joined with "\" under Mono.
+                    Dim img As Image = Image.FromStream(New FileStream(fileName, FileMode.Open, FileAccess.Read))
+                    g.DrawImage(img, GetX(), GetY(), Convert.ToSingle(img.Width / 6.25), Convert.ToSingle(img.Height / 6.25))
                 End If
                 myCheckData = New yCheckData
                 myCheckData.ScaleMode = CType(tmpScaleMode, ScaleModeEnum)
