@@ -32,7 +32,7 @@ for queue in check copy; do
   mkdir -p $R/pdf/$queue
   printf 'Out %s\nLabel 2\n' $R/pdf/$queue >/etc/cups/cups-pdf-$queue.conf
 done
-pgrep -x cupsd >/dev/null || cupsd
+lpstat -r 2>/dev/null | grep -q 'is running' || cupsd
 wait_for "lpstat -r | grep -q 'is running'" cupsd
 lpstat -p CheckPrinter >/dev/null 2>&1 || lpadmin -p CheckPrinter -E -v cups-pdf:/check -m drv:///sample.drv/generic.ppd 2>/dev/null
 lpstat -p CopyPrinter >/dev/null 2>&1 || lpadmin -p CopyPrinter -E -v cups-pdf:/copy -m drv:///sample.drv/generic.ppd 2>/dev/null
