@@ -57,12 +57,12 @@ Public Class Service
                 Dim first As Long = CLng(request.<CheckNum1>.Value), last As Long = CLng(request.<CheckNum2>.Value)
                 Return <GetChequeDataResult><%= From cheque In Batches(request).<Cheque>
                                                 Where CLng(cheque.@CheckNumber) >= first AndAlso (last = 0 OrElse CLng(cheque.@CheckNumber) <= last)
-                                                Let checkDate = CDate(cheque.Attribute("CheckDate"))
+                                                Let checkDate = CDate(cheque.Attribute("CheckDate")), amount = CDec(cheque.Attribute("Amount"))
                                                 Select <Cheque>
                                                            <Payee><%= cheque.@Payee %></Payee>
                                                            <CheckNumber><%= cheque.@CheckNumber %></CheckNumber>
-                                                           <Amount><%= CDec(cheque.Attribute("Amount")) %></Amount>
-                                                           <AmountFormatted><%= CDec(cheque.Attribute("Amount")).ToString("C", Money) %></AmountFormatted>
+                                                           <Amount><%= amount %></Amount>
+                                                           <AmountFormatted><%= amount.ToString("C", Money) %></AmountFormatted>
                                                            <CheckDate><%= checkDate %></CheckDate>
                                                            <CheckDateFormatted><%= checkDate.ToString("MM/dd/yyyy", Money) %></CheckDateFormatted>
                                                            <CheckId><%= cheque.@CheckId %></CheckId>
