@@ -187,9 +187,9 @@ Public Class talrarelProcessEmail
           For i As Integer = count - 1 To 0 Step -1
             Dim item As Object = messages.Item(i)
             If Not item Is Nothing Then
-              Dim message As Object
-              ' A failed retrieval is swallowed; message stays Nothing, so the save and forward
-              ' steps are skipped for this item.
+              Dim message As Object = Nothing
+              ' A failed retrieval is swallowed; message stays Nothing, so the save, forward and
+              ' delete steps are skipped for this item and it stays on the server.
               Try
                 message = oPOP3.RetrMailMessageEx(item)
               Catch ex As Exception
@@ -234,10 +234,8 @@ Public Class talrarelProcessEmail
                 ForwardBackupEmails(message, FileNames)
               End If
 
-              ' This runs for every non-null list item, including one whose retrieval failed and
-              ' left message as Nothing, so that message is deleted with no files saved and no
-              ' backup sent.
-              oPOP3.Dele(item)
+              ' Only a retrieved message is deleted.
+              If Not message Is Nothing Then oPOP3.Dele(item)
             End If
           Next
         End If
@@ -272,41 +270,45 @@ Public Class talrarelProcessEmail
             SMTPPort = 25
           End If
 
-          Dim client As New SmtpClient(SMTPServerName & "", SMTPPort)
-          Dim fromId As String = EmailId & ""
-          ' SMTP logs in as EmailId using the POP3 password.
-          client.Credentials = New System.Net.NetworkCredential(fromId, EmailPassword & "")
-          client.EnableSsl = IsSmtpSSL
-          '*1000 to convert Timeout in seconds
-          client.Timeout = EmailServerTimeOut * 1000
-          Dim mail As New MailMessage
-          With mail
-            .From = New MailAddress(fromId)
+          Using client As New SmtpClient(SMTPServerName & "", SMTPPort)
+            Dim fromId As String = EmailId & ""
+            ' SMTP logs in as EmailId using the POP3 password.
+            client.Credentials = New System.Net.NetworkCredential(fromId, EmailPassword & "")
+            client.EnableSsl = IsSmtpSSL
+            '*1000 to convert Timeout in seconds
+            client.Timeout = EmailServerTimeOut * 1000
+            ' The attachments are disposed too, which closes the saved PDFs; Mono's MailMessage.Dispose
+            ' leaves them open.
+            Using mail As New MailMessage, attachedFiles As AttachmentCollection = mail.Attachments
+              With mail
+                .From = New MailAddress(fromId)
 
-            .Body = IIf(FileNames.Count = 0, "We were unable to process this attachment via Process Email." _
-            + "Email is not processed", "").ToString() & message.Body
-            .BodyEncoding = message.BodyEncoding
-            .IsBodyHtml = message.IsBodyHtml
-            .Sender = New MailAddress(fromId)
-            .Subject = message.Subject
-            .SubjectEncoding = message.SubjectEncoding
-            For Each t As String In strTempAttachments
-              If Not t & "" = "" Then
-                ' Entries without both "@" and "." are skipped; if no recipient remains, nothing
-                ' is sent and False is returned.
-                If t.IndexOf("@"c) > -1 AndAlso t.IndexOf("."c) > -1 Then
-                  .[To].Add(New System.Net.Mail.MailAddress(t))
-                End If
+                .Body = IIf(FileNames.Count = 0, "We were unable to process this attachment via Process Email." _
+                + "Email is not processed", "").ToString() & message.Body
+                .BodyEncoding = message.BodyEncoding
+                .IsBodyHtml = message.IsBodyHtml
+                .Sender = New MailAddress(fromId)
+                .Subject = message.Subject
+                .SubjectEncoding = message.SubjectEncoding
+                For Each t As String In strTempAttachments
+                  If Not t & "" = "" Then
+                    ' Entries without both "@" and "." are skipped; if no recipient remains, nothing
+                    ' is sent and False is returned.
+                    If t.IndexOf("@"c) > -1 AndAlso t.IndexOf("."c) > -1 Then
+                      .[To].Add(New System.Net.Mail.MailAddress(t))
+                    End If
+                  End If
+                Next
+                For Each sFilename As String In FileNames
+                  mail.Attachments.Add(New Attachment(sFilename))
+                Next
+              End With
+              If mail.To.Count > 0 Then
+                client.Send(mail)
+                Return True
               End If
-            Next
-            For Each sFilename As String In FileNames
-              mail.Attachments.Add(New Attachment(sFilename))
-            Next
-          End With
-          If mail.To.Count > 0 Then
-            client.Send(mail)
-            Return True
-          End If
+            End Using
+          End Using
         End If
       End If
 

@@ -123,6 +123,8 @@ Public Class talrarelPrintChecks
     ''' Columns for the image cache: the file name and the image bytes.
     ''' </summary>
     Private Sub SetImageTable()
+        ' A later PrintChecks on the same instance keeps the columns and the cached images.
+        If dtImage.Columns.Count > 0 Then Exit Sub
         dtImage.Columns.Add("filename", GetType(String))
         dtImage.Columns.Add("bImage", GetType(Object))
     End Sub
@@ -386,6 +388,7 @@ Public Class talrarelPrintChecks
 
                 Dim s As String = CType(yCheckLine.Params(0), String)
                 g.DrawString(s, f, Brushes.Black, GetX(), GetY())
+                f.Dispose()
             Case "PrintR"
                 If myIsCopy = True And myCheckData.FontName = "AdvMICR" Then Exit Sub
 
@@ -402,6 +405,8 @@ Public Class talrarelPrintChecks
                 sf.Alignment = StringAlignment.Far
                 sf.LineAlignment = StringAlignment.Far
                 g.DrawString(s, f, Brushes.Black, rect, sf)
+                sf.Dispose()
+                f.Dispose()
 
             Case "PaintPicture"
 
@@ -471,6 +476,8 @@ Public Class talrarelPrintChecks
                             ' Divides pixels by 6.25 to get hundredths of an inch, so a
                             ' 625-pixel-wide image draws one inch wide.
                             g.DrawImage(img, GetX(), GetY(), Convert.ToSingle(img.Width / 6.25), Convert.ToSingle(img.Height / 6.25))
+                            img.Dispose()
+                            ms.Dispose()
                         End If
                     End If
                 End If

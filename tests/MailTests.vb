@@ -39,6 +39,21 @@ Public Class MailTests
         Assert.Equal(2, sent(1).Attachments.Count())
         Assert.StartsWith("Body of Statement", sent(1).TextBody)
         Assert.Equal(0, Count())
+        ' Forwarding no longer holds the saved PDFs open.
+        For Each pdf As String In Directory.GetFiles(folder)
+            File.Open(pdf, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Dispose()
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub A_message_that_fails_to_retrieve_stays_on_the_server_and_is_not_forwarded()
+        File.WriteAllText(Path.Combine(Mailbox, "new", Date.Now.Ticks & ".eml"), "No header here" & vbCrLf & vbCrLf & "Body" & vbCrLf)
+        Deliver("Invoice 1", "a.pdf")
+
+        Processor("backup@example.com").ProcessEmailMessages(10)
+
+        Assert.Equal({"Invoice 1"}, Forwarded().Select(Function(m) m.Subject))
+        Assert.Equal(1, Count())
     End Sub
 
     <Fact>

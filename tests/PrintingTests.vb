@@ -71,6 +71,18 @@ Public Class PrintingTests
     End Sub
 
     <Fact>
+    Public Sub PrintChecks_prints_a_second_job_on_the_same_instance()
+        Dim printChecks As New talrarelPrintChecks
+
+        Dim jobs = PrintJobs(Sub()
+                                 printChecks.PrintChecks(Settings(1), Spool(Cheque("Alpha")), "", Nothing)
+                                 printChecks.PrintChecks(Settings(1), Spool(Cheque("Beta")), "", Nothing)
+                             End Sub)
+
+        Assert.Equal({"Alpha", "Beta"}, jobs.Select(Function(j) j.Text.Trim().Split()(0)))
+    End Sub
+
+    <Fact>
     Public Sub An_extended_stub_goes_to_the_copy_printer_and_the_next_cheque_back_to_the_check_printer()
         Dim jobs = Print(Settings(1), Nothing, Cheque("Alpha", stub:="Invoice 42"), Cheque("Beta"))
 
