@@ -28,12 +28,19 @@ Public Class talrarelProcessEmail
   Private myIsSmtpSSL As Boolean
   Private myEmailServerTimeOut As Integer
 
+  ''' <summary>
+  ''' Where GetPOP3ClientObject loads the POP3 client DLL from.
+  ''' </summary>
+  Private Function POP3DllPath() As String
+    Return My.Application.Info.DirectoryPath + "\TALRAREL.Utils.Lorlavel.Pop3.dll"
+  End Function
+
   Public Function IsPOP3DllExist() As Boolean
-    Return File.Exists(My.Application.Info.DirectoryPath + "\TALRAREL.Utils.Lorlavel.Pop3.dll")
+    Return File.Exists(POP3DllPath())
   End Function
 
   Public Function SavePOP3Dll(ByVal stream As System.IO.Stream) As Boolean
-    Using dll As New FileStream(My.Application.Info.DirectoryPath + "\TALRAREL.Utils.Lorlavel.Pop3.dll", FileMode.Create)
+    Using dll As New FileStream(POP3DllPath(), FileMode.Create)
       stream.CopyTo(dll)
     End Using
     Return True
@@ -352,10 +359,9 @@ Public Class talrarelProcessEmail
 
   Private Function GetPOP3ClientObject(ByVal HostName As String, ByVal EmailPort As Integer, ByVal IsSSL As Boolean, ByVal Email As String, _
                                ByVal EmailPassword As String) As Object
-    Dim exePath As String = My.Application.Info.DirectoryPath
     ' The client is loaded late-bound by reflection, so its members are resolved only at run time;
-    ' the DLL must sit in this directory under exactly this name.
-    Dim _POP3Assembly As Assembly = Assembly.LoadFile((exePath + "\TALRAREL.Utils.Lorlavel.Pop3.dll"))
+    ' the DLL must sit at POP3DllPath, under exactly that name.
+    Dim _POP3Assembly As Assembly = Assembly.LoadFile(POP3DllPath())
     Dim _POP3Type As Type = _POP3Assembly.GetType("TALRAREL.Utils.Lorlavel.Pop3.Mail.talrarelPop3Client")
     Dim oPOP3 As Object
     ' The argument order must match the client's five-parameter constructor.
