@@ -4,10 +4,10 @@ Imports System.Runtime.InteropServices
 Imports System.Net.Mail
 
 ''' <summary>
-''' These GUIDs must match the constants below; changing them breaks COM clients that are already
+''' The GUIDs are the constants below; changing them breaks COM clients that are already
 ''' registered.
 ''' </summary>
-<Microsoft.VisualBasic.ComClass("5aa3a4b3-6461-4dff-b6c4-b5476583b968", "f4ce8ef1-e216-4d3d-80ad-c29567350576", "99f009f5-bf95-454a-93a3-02eaa154346c")> _
+<ComClass(talrarelProcessEmail.ClassId, talrarelProcessEmail.InterfaceId, talrarelProcessEmail.EventsId)> _
 Public Class talrarelProcessEmail
 
 #Region "COM GUIDs"
