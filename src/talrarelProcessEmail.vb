@@ -164,9 +164,9 @@ Public Class talrarelProcessEmail
   End Function
 
   Public Function ProcessEmailMessages(ByVal MaxMessageCount As Integer) As String
-    Dim strTempFile As String = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments) + "\Lorlavel\ProcessEmail\"
+    Dim strProcessEmailFolder As String = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments) + "\Lorlavel\ProcessEmail\"
     ' A new GUID folder per run keeps files from separate runs apart.
-    Dim sSavePath As String = strTempFile + "\" + Guid.NewGuid.ToString()
+    Dim sSavePath As String = strProcessEmailFolder + "\" + Guid.NewGuid.ToString()
     Dim oPOP3 As Object
     oPOP3 = GetPOP3ClientObject(EmailHostName, EmailPort, IsEmailSSL, Username, EmailPassword)
 
@@ -213,25 +213,24 @@ Public Class talrarelProcessEmail
 
                 Dim FileNames As New Generic.List(Of String) 'record actual file names written to disk
                 If Not message Is Nothing AndAlso Not message.Attachments Is Nothing AndAlso message.Attachments.Count > 0 Then
-                  For Each t As Object In message.Attachments
-                    If t.Name.ToLower.EndsWith(".pdf") Then
-                      If (t.ContentStream.Length > 0) Then
-                        Dim byData(t.ContentStream.Length - 1) As Byte
-                        t.ContentStream.Read(byData, 0, byData.Length)
+                  For Each attachment As Object In message.Attachments
+                    If attachment.Name.ToLower.EndsWith(".pdf") Then
+                      If (attachment.ContentStream.Length > 0) Then
+                        Dim byData(attachment.ContentStream.Length - 1) As Byte
+                        attachment.ContentStream.Read(byData, 0, byData.Length)
                         ' The counter runs across the whole run, so attachments with the same name
                         ' from different messages do not overwrite each other, e.g. the second
                         ' "inv.pdf" is saved as "2inv.pdf".
                         counter = counter + 1
                         ' Path.GetFileName keeps only the last part of the attachment name, so the
                         ' file lands directly in sSavePath.
-                        Dim sAttachmentName As String = Path.GetFileName(CStr(t.Name))
+                        Dim sAttachmentName As String = Path.GetFileName(CStr(attachment.Name))
                         Dim sFileName As String = sSavePath & "\" & counter & sAttachmentName
                         FileNames.Add(sFileName) 'record actual file names written to disk
                         My.Computer.FileSystem.WriteAllBytes(sFileName, byData, False)
                         byData = Nothing
-                        Dim SourceFilename As String = sFileName
                         Dim DestFilename As String = sSavePath & "\CurrentMsgFiles\" & counter & sAttachmentName
-                        My.Computer.FileSystem.CopyFile(SourceFilename, DestFilename)
+                        My.Computer.FileSystem.CopyFile(sFileName, DestFilename)
                       End If
                     End If
                   Next
@@ -261,12 +260,12 @@ Public Class talrarelProcessEmail
       If FWBackupToEmailAddr & "" = "" Then
         Return True
       End If
-      Dim strTempAttachments() As String = Nothing
+      Dim strRecipients() As String = Nothing
       If Not FWBackupToEmailAddr & "" = "" Then
         ' Both ";" and "^" separate addresses.
-        strTempAttachments = (FWBackupToEmailAddr & "").ToString.Replace(";", "^").Split("^"c)
+        strRecipients = (FWBackupToEmailAddr & "").Replace(";", "^").Split("^"c)
       End If
-      If Not strTempAttachments Is Nothing AndAlso strTempAttachments.Length > 0 Then
+      If Not strRecipients Is Nothing AndAlso strRecipients.Length > 0 Then
         If SMTPServerName & "" = "" Then
           Return False
         Else
@@ -291,18 +290,18 @@ Public Class talrarelProcessEmail
                 .From = New MailAddress(fromId)
 
                 .Body = IIf(FileNames.Count = 0, "We were unable to process this attachment via Process Email." _
-                + "Email is not processed", "").ToString() & message.Body
+                + "Email is not processed", "") & message.Body
                 .BodyEncoding = message.BodyEncoding
                 .IsBodyHtml = message.IsBodyHtml
                 .Sender = New MailAddress(fromId)
                 .Subject = message.Subject
                 .SubjectEncoding = message.SubjectEncoding
-                For Each t As String In strTempAttachments
-                  If Not t & "" = "" Then
+                For Each address As String In strRecipients
+                  If Not address & "" = "" Then
                     ' Entries without both "@" and "." are skipped; if no recipient remains, nothing
                     ' is sent and False is returned.
-                    If t.IndexOf("@"c) > -1 AndAlso t.IndexOf("."c) > -1 Then
-                      .[To].Add(New System.Net.Mail.MailAddress(t))
+                    If address.IndexOf("@"c) > -1 AndAlso address.IndexOf("."c) > -1 Then
+                      .[To].Add(New System.Net.Mail.MailAddress(address))
                     End If
                   End If
                 Next
@@ -346,8 +345,7 @@ Public Class talrarelProcessEmail
       If messages.Count > 0 Then
         For counter As Integer = messages.Count - 1 To 0 Step -1
           Dim item As Object = messages.Item(counter)
-          Dim message As Object = oPOP3.RetrMailMessageEx(item)
-          oMessage = message
+          oMessage = oPOP3.RetrMailMessageEx(item)
         Next
       End If
       oPOP3.Noop()
@@ -361,13 +359,11 @@ Public Class talrarelProcessEmail
                                ByVal EmailPassword As String) As Object
     ' The client is loaded late-bound by reflection, so its members are resolved only at run time;
     ' the DLL must sit at POP3DllPath, under exactly that name.
-    Dim _POP3Assembly As Assembly = Assembly.LoadFile(POP3DllPath())
-    Dim _POP3Type As Type = _POP3Assembly.GetType("TALRAREL.Utils.Lorlavel.Pop3.Mail.talrarelPop3Client")
-    Dim oPOP3 As Object
+    Dim pop3Assembly As Assembly = Assembly.LoadFile(POP3DllPath())
+    Dim pop3Type As Type = pop3Assembly.GetType("TALRAREL.Utils.Lorlavel.Pop3.Mail.talrarelPop3Client")
     ' The argument order must match the client's five-parameter constructor.
-    oPOP3 = Activator.CreateInstance _
-                (_POP3Type, HostName, EmailPort, IsSSL, Email, EmailPassword)
-    Return oPOP3
+    Return Activator.CreateInstance _
+                (pop3Type, HostName, EmailPort, IsSSL, Email, EmailPassword)
   End Function
 
 End Class
