@@ -327,13 +327,12 @@ Public Class talrarelPrintChecks
             Case "FontSize"
                 myCheckData.FontSize = CType(yCheckLine.Params(0), Decimal)
             Case "FontBold"
-                ' -1 is the VB True value. For any other value, Xor clears the bit only when
-                ' it is already set (Bold 1, Italic 2, Underline 4, Strikeout 8).
+                ' -1 is the VB True value. For any other value, Xor clears the style only when
+                ' it is already set.
                 If CType(yCheckLine.Params(0), Integer) = -1 Then
                     myCheckData.FontStyle = myCheckData.FontStyle Or FontStyle.Bold
                 Else
-                    Dim i As Integer = CInt(myCheckData.FontStyle) And 1
-                    If i = 1 Then
+                    If (myCheckData.FontStyle And FontStyle.Bold) = FontStyle.Bold Then
                         myCheckData.FontStyle = myCheckData.FontStyle Xor FontStyle.Bold
                     End If
                 End If
@@ -341,8 +340,7 @@ Public Class talrarelPrintChecks
                 If CType(yCheckLine.Params(0), Integer) = -1 Then
                     myCheckData.FontStyle = myCheckData.FontStyle Or FontStyle.Italic
                 Else
-                    Dim i As Integer = CInt(myCheckData.FontStyle) And 2
-                    If i = 2 Then
+                    If (myCheckData.FontStyle And FontStyle.Italic) = FontStyle.Italic Then
                         myCheckData.FontStyle = myCheckData.FontStyle Xor FontStyle.Italic
                     End If
                 End If
@@ -350,8 +348,7 @@ Public Class talrarelPrintChecks
                 If CType(yCheckLine.Params(0), Integer) = -1 Then
                     myCheckData.FontStyle = myCheckData.FontStyle Or FontStyle.Underline
                 Else
-                    Dim i As Integer = CInt(myCheckData.FontStyle) And 4
-                    If i = 4 Then
+                    If (myCheckData.FontStyle And FontStyle.Underline) = FontStyle.Underline Then
                         myCheckData.FontStyle = myCheckData.FontStyle Xor FontStyle.Underline
                     End If
                 End If
@@ -359,17 +356,15 @@ Public Class talrarelPrintChecks
                 If CType(yCheckLine.Params(0), Integer) = -1 Then
                     myCheckData.FontStyle = myCheckData.FontStyle Or FontStyle.Strikeout
                 Else
-                    Dim i As Integer = CInt(myCheckData.FontStyle) And 8
-                    If i = 8 Then
+                    If (myCheckData.FontStyle And FontStyle.Strikeout) = FontStyle.Strikeout Then
                         myCheckData.FontStyle = myCheckData.FontStyle Xor FontStyle.Strikeout
                     End If
                 End If
             Case "ScaleMode"
-                Dim i As Integer = CInt(CType(yCheckLine.Params(0), Integer))
-                Select Case i
-                    Case 1 'Twips
+                Select Case CInt(yCheckLine.Params(0))
+                    Case ScaleModeEnum.Twips
                         myCheckData.ScaleMode = ScaleModeEnum.Twips
-                    Case 2 ' points
+                    Case ScaleModeEnum.Points
                         myCheckData.ScaleMode = ScaleModeEnum.Points
                 End Select
             Case "PaperSize"
@@ -414,7 +409,7 @@ Public Class talrarelPrintChecks
                 'and have a response stream that contains an image
                 Dim fileName As String = CType(yCheckLine.Params(0), String)
                 fileName = fileName.ToUpper.Trim
-                Dim tmpScaleMode As Integer = CInt(myCheckData.ScaleMode)
+                Dim tmpScaleMode As ScaleModeEnum = myCheckData.ScaleMode
                 myCheckData.CurrentX = Convert.ToSingle(yCheckLine.Params(1))
                 myCheckData.CurrentY = Convert.ToSingle(yCheckLine.Params(2))
                 Dim bIsJPG As Boolean
@@ -484,14 +479,14 @@ Public Class talrarelPrintChecks
                 ' After each picture the drawing state is rebuilt and only ScaleMode is kept,
                 ' so font and position commands must be sent again before more text.
                 myCheckData = New yCheckData
-                myCheckData.ScaleMode = CType(tmpScaleMode, ScaleModeEnum)
+                myCheckData.ScaleMode = tmpScaleMode
 
 
             Case "PaintPicture2"
 
                 Dim fileName As String = CType(yCheckLine.Params(0), String)
                 fileName = fileName.ToUpper.Trim
-                Dim tmpScaleMode As Integer = CInt(myCheckData.ScaleMode)
+                Dim tmpScaleMode As ScaleModeEnum = myCheckData.ScaleMode
                 myCheckData.CurrentX = Convert.ToSingle(yCheckLine.Params(1))
                 myCheckData.CurrentY = Convert.ToSingle(yCheckLine.Params(2))
 
@@ -537,7 +532,7 @@ Public Class talrarelPrintChecks
                     g.DrawImage(img, GetX(), GetY(), Convert.ToSingle(img.Width / 6.25), Convert.ToSingle(img.Height / 6.25))
                 End If
                 myCheckData = New yCheckData
-                myCheckData.ScaleMode = CType(tmpScaleMode, ScaleModeEnum)
+                myCheckData.ScaleMode = tmpScaleMode
 
 
             Case "NonNegotiable"
