@@ -100,15 +100,15 @@ Public Class talrarelPrintChecks
     ''' Only the first PaperSize line in the file is used.
     ''' </summary>
     Private Sub ReadPaperKind(ByVal fileName As String)
-        tr = New StreamReader(myFileName, System.Text.Encoding.Default)
+        tr = New StreamReader(fileName, System.Text.Encoding.Default)
         Dim s As String
 
         While tr.Peek <> -1
             s = tr.ReadLine
-            Dim s2 As String() = ParseCSVLine(s)
+            Dim fields As String() = ParseCSVLine(s)
 
-            If s2(0) = "PaperSize" Then
-                myPaperKind = CInt(s2(1))
+            If fields(0) = "PaperSize" Then
+                myPaperKind = CInt(fields(1))
                 Exit While
             End If
 
@@ -133,10 +133,10 @@ Public Class talrarelPrintChecks
     'The main print check method.  This prints the check.  It can also collate checks
     'Copy printer and settings preempt regular checks - a copy will print for every check or extended stub if it exists
     Public Sub PrintChecks(ByVal settings As talrarelPrinterSettings, ByVal fileName As String, ByVal cookies As String, ByVal yCheckURL As String)
-        Dim lineCount As Integer = 0
+        Dim endDocCount As Integer = 0
         Dim i As Integer, j As Integer
         Dim s As String
-        Dim s2() As String
+        Dim fields() As String
         Dim chkCount As Integer
 
         pdoc = New PrintDocument
@@ -164,9 +164,9 @@ Public Class talrarelPrintChecks
             tr = New StreamReader(myFileName, System.Text.Encoding.Default)
             While tr.Peek <> -1
                 s = tr.ReadLine
-                s2 = ParseCSVLine(s)
+                fields = ParseCSVLine(s)
 
-                If s2(0) = "EndDoc" Then chkCount = chkCount + 1
+                If fields(0) = "EndDoc" Then chkCount = chkCount + 1
             End While
             tr.Close()
 
@@ -180,15 +180,15 @@ Public Class talrarelPrintChecks
                     tr = New StreamReader(myFileName, System.Text.Encoding.Default)
 
                     'Position the reader
-                    lineCount = 0
+                    endDocCount = 0
                     ' Skips lines until i EndDoc lines have been read, so this pass starts at
                     ' check i. For example, with i = 2 the reader stops just after the second
                     ' EndDoc.
                     While tr.Peek <> -1
-                        If lineCount = i Then Exit While
+                        If endDocCount = i Then Exit While
                         s = tr.ReadLine
-                        s2 = ParseCSVLine(s)
-                        If s2(0) = "EndDoc" Then lineCount = lineCount + 1
+                        fields = ParseCSVLine(s)
+                        If fields(0) = "EndDoc" Then endDocCount = endDocCount + 1
                     End While
 
                     myIsExtendedStub = False
@@ -245,7 +245,7 @@ Public Class talrarelPrintChecks
     ''' </summary>
     Private Sub PrintPageHandler(ByVal sender As Object, ByVal args As PrintPageEventArgs)
         Dim s As String
-        Dim s2() As String
+        Dim fields() As String
         Dim yLine As yCheckLine
 
         g = args.Graphics
@@ -256,14 +256,14 @@ Public Class talrarelPrintChecks
             s = tr.ReadLine
             If s Is Nothing Then Exit While
             ' NoTrim keeps leading and trailing spaces in printed text.
-            s2 = ParseCSVLine(s, True)
+            fields = ParseCSVLine(s, True)
             yLine = New yCheckLine
-            yLine.Type = s2(0)
+            yLine.Type = fields(0)
             ' A line holding only a command name gives an empty Params array.
-            ReDim yLine.Params(s2.Length - 2)
+            ReDim yLine.Params(fields.Length - 2)
             Dim i As Integer
-            For i = 1 To s2.Length - 1
-                yLine.Params(i - 1) = s2(i)
+            For i = 1 To fields.Length - 1
+                yLine.Params(i - 1) = fields(i)
             Next
 
             'Collate page control first
@@ -412,17 +412,17 @@ Public Class talrarelPrintChecks
                 Dim tmpScaleMode As ScaleModeEnum = myCheckData.ScaleMode
                 myCheckData.CurrentX = Convert.ToSingle(yCheckLine.Params(1))
                 myCheckData.CurrentY = Convert.ToSingle(yCheckLine.Params(2))
-                Dim bIsJPG As Boolean
+                Dim bIsSignature As Boolean
 
                 ' Names containing SIG with an image extension count as signatures. On copies
                 ' they are replaced by NON-NEGOTIABLE text, and the flag stops a later
                 ' NonNegotiable command from drawing a second one.
                 If fileName.Contains("SIG") Then
-                    If fileName.EndsWith(".BMP") Or fileName.EndsWith(".JPG") Or fileName.EndsWith(".JPEG") Or fileName.EndsWith(".TIF") Or fileName.EndsWith(".GIF") Then bIsJPG = True
+                    If fileName.EndsWith(".BMP") Or fileName.EndsWith(".JPG") Or fileName.EndsWith(".JPEG") Or fileName.EndsWith(".TIF") Or fileName.EndsWith(".GIF") Then bIsSignature = True
 
                 End If
 
-                If bIsJPG = True And myIsCopy = True Then
+                If bIsSignature = True And myIsCopy = True Then
                     Dim f As New Font("Arial", 14, FontStyle.Regular)
                     Dim s As String = "NON-NEGOTIABLE"
                     myIsNonNegotiablePrinted = True
@@ -435,7 +435,7 @@ Public Class talrarelPrintChecks
                         'Get Filename from FilePath
                         Dim oFi As New System.IO.FileInfo(fileName)
                         Dim yCheckSvc As New Svc.GLyCheckUtils
-                        If myYCheckURL IsNot Nothing Then yCheckSvc.Url = myYCheckURL
+                        yCheckSvc.Url = myYCheckURL
 
                         Dim bImage As Byte() = Nothing
                         Dim oRow As DataRow
@@ -490,14 +490,14 @@ Public Class talrarelPrintChecks
                 myCheckData.CurrentX = Convert.ToSingle(yCheckLine.Params(1))
                 myCheckData.CurrentY = Convert.ToSingle(yCheckLine.Params(2))
 
-                Dim bIsJPG As Boolean
+                Dim bIsSignature As Boolean
 
                 If fileName.Contains("SIG") Then
-                    If fileName.EndsWith(".BMP") Or fileName.EndsWith(".JPG") Or fileName.EndsWith(".JPEG") Or fileName.EndsWith(".TIF") Or fileName.EndsWith(".GIF") Then bIsJPG = True
+                    If fileName.EndsWith(".BMP") Or fileName.EndsWith(".JPG") Or fileName.EndsWith(".JPEG") Or fileName.EndsWith(".TIF") Or fileName.EndsWith(".GIF") Then bIsSignature = True
 
                 End If
 
-                If bIsJPG = True And myIsCopy = True Then
+                If bIsSignature = True And myIsCopy = True Then
                     Dim f As New Font("Arial", 14, FontStyle.Regular)
                     Dim s As String = "NON-NEGOTIABLE"
                     myIsNonNegotiablePrinted = True
@@ -509,7 +509,7 @@ Public Class talrarelPrintChecks
                     If mySettings.BMPLocation Is Nothing OrElse mySettings.BMPLocation.Trim = "" Then mySettings.BMPLocation = "C:\Program Files\Caldanex Systems\yCheck"
                     ' A trailing backslash is removed so that joining with "\" gives only one
                     ' separator.
-                    If Strings.Right(mySettings.BMPLocation, 1) = "\" Then mySettings.BMpLocation = Strings.Left(mySettings.BMPLocation, Len(mySettings.BMpLocation) - 1)
+                    If Strings.Right(mySettings.BMPLocation, 1) = "\" Then mySettings.BMPLocation = Strings.Left(mySettings.BMPLocation, Len(mySettings.BMPLocation) - 1)
 
                     fileName = mySettings.BMPLocation & "\" & CType(yCheckLine.Params(0), String).ToUpper.Trim
 
@@ -608,7 +608,7 @@ Public Class talrarelPrintChecks
         Dim iFirst As Integer
         For Each match In regex.Matches(CsvLine)
             value = CsvLine.Substring(iFirst, match.Index - iFirst)
-            value = TrimCsvLine(value)
+            value = UnquoteCsvValue(value)
             If NoTrim Then
                 arry.Add(value)
             Else
@@ -619,7 +619,7 @@ Public Class talrarelPrintChecks
 
         ' get the last field (as the regex ignores it)
         value = CsvLine.Substring(iFirst, CsvLine.Length - iFirst)
-        value = TrimCsvLine(value)
+        value = UnquoteCsvValue(value)
         If NoTrim Then
             arry.Add(value)
         Else
@@ -634,7 +634,7 @@ Public Class talrarelPrintChecks
     ''' A doubled quote becomes a literal quote and other quotes are dropped. For example, "say
     ''' ""hi""" becomes say "hi", and a field of exactly two quotes becomes empty.
     ''' </summary>
-    Private Function TrimCsvLine(ByVal s As String) As String
+    Private Function UnquoteCsvValue(ByVal s As String) As String
         If s = """""" Then s = ""
 
         s = s.Replace("""""", "<doubleQ>") ' strip out any doubleQuotes
